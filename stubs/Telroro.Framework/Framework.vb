@@ -6,18 +6,13 @@ Namespace Platform
 
     Public Class ESSession
 
-        Private ReadOnly localCaches As New Dictionary(Of Caches.CacheScope, Caches.IAnyCache)
+        Private ReadOnly localCaches As New Concurrent.ConcurrentDictionary(Of Caches.CacheScope, Caches.IAnyCache)
 
         ''' <summary>
         ''' Returns this session's cache for the scope, made on first use.
         ''' </summary>
         Public Function GetLocalCache(ByVal scope As Caches.CacheScope) As Caches.IAnyCache
-            SyncLock localCaches
-                If Not localCaches.ContainsKey(scope) Then
-                    localCaches.Add(scope, New Caches.KeyedCache())
-                End If
-                Return localCaches(scope)
-            End SyncLock
+            Return localCaches.GetOrAdd(scope, Function(key) New Caches.KeyedCache())
         End Function
 
     End Class
