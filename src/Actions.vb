@@ -44,12 +44,12 @@ Public Class Actions
         ' Only a one-row dataset is evicted and saved; any other row count does nothing.
         If actionDataSet._Actions.Rows.Count = 1 Then
             Dim _dsRow As BE.Actions.ActionsRow = CType(actionDataSet._Actions.Rows(0), BE.Actions.ActionsRow)
-            Dim cachedObject As Caches.IDAL.Caches = Me.cacheForGID(session)
+            Dim cache As Caches.IDAL.Caches = Me.cacheForGID(session)
             Dim key As String = _dsRow.GID.ToString()
             ' Evicting inside the lock that covers the save stops a read from re-caching the old
             ' row in between.
             SyncLock Me
-                cachedObject.Remove(key)
+                cache.Remove(key)
                 Actions.dal.Save(session, actionDataSet)
             End SyncLock
 

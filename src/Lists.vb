@@ -47,12 +47,12 @@ Public Class Lists
         ' Any row count other than one skips both the eviction and the save.
         If listDataSet._Lists.Rows.Count = 1 Then
             Dim _dsRow As BE.Lists.ListsRow = CType(listDataSet._Lists.Rows(0), BE.Lists.ListsRow)
-            Dim cachedObject As Caches.IDAL.Caches = Me.cacheForGID(session)
+            Dim cache As Caches.IDAL.Caches = Me.cacheForGID(session)
             Dim key As String = _dsRow.GID.ToString()
             ' Evicting and saving under one lock stops a read from re-caching the old list between
             ' the two steps. If the save fails, the entry stays evicted.
             SyncLock Me
-                cachedObject.Remove(key)
+                cache.Remove(key)
                 dal.Save(session, listDataSet)
             End SyncLock
         End If
@@ -61,10 +61,10 @@ Public Class Lists
     Public Sub Save(ByVal session As Platform.ESSession, ByVal listDataSet As BE.Lists, ByVal namespaceName As String) Implements ICAL.Lists.Save
         If listDataSet._Lists.Rows.Count = 1 Then
             Dim _dsRow As BE.Lists.ListsRow = CType(listDataSet._Lists.Rows(0), BE.Lists.ListsRow)
-            Dim cachedObject As Caches.IDAL.Caches = Me.cacheForGID(session)
+            Dim cache As Caches.IDAL.Caches = Me.cacheForGID(session)
             Dim key As String = _dsRow.GID.ToString()
             SyncLock Me
-                cachedObject.Remove(key)
+                cache.Remove(key)
                 dal.Save(session, listDataSet, namespaceName)
             End SyncLock
         End If
@@ -82,12 +82,12 @@ Public Class Lists
     End Function
 
     Public Sub Delete(session As ESSession, listGID As System.Guid) Implements ICAL.Lists.Delete
-        Dim cachedObject As Caches.IDAL.Caches = Me.cacheForGID(session)
+        Dim cache As Caches.IDAL.Caches = Me.cacheForGID(session)
         Dim key As String = listGID.ToString()
         SyncLock Me
                 ' The entry is evicted before the delete, under the same lock, so a read cannot
                 ' cache the list while it is being deleted.
-                cachedObject.Remove(key)
+                cache.Remove(key)
                 dal.Delete(session, listGID)
             End SyncLock
     End Sub

@@ -48,12 +48,12 @@ Public Class TestCases
         ' A dataset with zero or several rows is neither evicted nor saved.
         If testCaseDataSet._TestCases.Rows.Count = 1 Then
             Dim _dsRow As BE.TestCases.TestCasesRow = CType(testCaseDataSet._TestCases.Rows(0), BE.TestCases.TestCasesRow)
-            Dim cachedObject As Caches.IDAL.Caches = Me.cacheForGID(session)
+            Dim cache As Caches.IDAL.Caches = Me.cacheForGID(session)
             Dim key As String = _dsRow.GID.ToString()
             ' Evicting inside the lock that covers the save keeps a read from caching the old test
             ' case in between. If the save fails, the entry stays evicted.
             SyncLock Me
-                cachedObject.Remove(key)
+                cache.Remove(key)
                 dal.Save(session, testCaseDataSet)
             End SyncLock
         End If
@@ -62,10 +62,10 @@ Public Class TestCases
     Public Sub Save(ByVal session As Platform.ESSession, ByVal testCaseDataSet As BE.TestCases, ByVal namespaceName As String) Implements ICAL.TestCases.Save
         If testCaseDataSet._TestCases.Rows.Count = 1 Then
             Dim _dsRow As BE.TestCases.TestCasesRow = CType(testCaseDataSet._TestCases.Rows(0), BE.TestCases.TestCasesRow)
-            Dim cachedObject As Caches.IDAL.Caches = Me.cacheForGID(session)
+            Dim cache As Caches.IDAL.Caches = Me.cacheForGID(session)
             Dim key As String = _dsRow.GID.ToString()
             SyncLock Me
-                cachedObject.Remove(key)
+                cache.Remove(key)
                 dal.Save(session, testCaseDataSet, namespaceName)
             End SyncLock
         End If
@@ -89,12 +89,12 @@ Public Class TestCases
     End Function
 
     Public Sub Delete(session As ESSession, testCaseGID As System.Guid) Implements ICAL.TestCases.Delete
-        Dim cachedObject As Caches.IDAL.Caches = Me.cacheForGID(session)
+        Dim cache As Caches.IDAL.Caches = Me.cacheForGID(session)
         Dim key As String = testCaseGID.ToString()
         ' Eviction comes first under the lock, so a read cannot cache the test case while it is
         ' being deleted.
         SyncLock Me
-                cachedObject.Remove(key)
+                cache.Remove(key)
                 dal.Delete(session, testCaseGID)
             End SyncLock
     End Sub
